@@ -10,7 +10,7 @@ Partial Public Class TorvoTec_ColorBar
     Private Pt As Point
     Private Pt2 As Point
     Private sz As Size
-    Private pts As Point()
+    Private pts(4) As Point
 
     Private y As Integer
 
@@ -341,6 +341,7 @@ Public Property BarImage() As Bitmap
 
 
 
+            drawRect(g)
             ' The designer's default image is not drawn on this path; only an image assigned
             ' through BarImage is.
             If bmp Is PictureBox1.Image Then
@@ -351,7 +352,6 @@ Public Property BarImage() As Bitmap
                 End If
             End If
             draw(g)
-            drawRect(g)
 
             CB = False
 
