@@ -1,5 +1,3 @@
-Imports SynoBex
-
 ' Shows one TorvoTec_ColorBar and a label with its Value.
 Module Program
     Sub Main()

@@ -1,5 +1,3 @@
-Imports SynoBex
-
 Public Class ColorBarTests
     Private ReadOnly host As New Form()
 
@@ -30,9 +28,9 @@ Public Class ColorBarTests
     End Function
 
     ' Whether the pointer's black outline shows within 7 pixels of x, in the rows under its tip.
-    Private Shared Function PointerNear(bmp As Bitmap, x As Integer, Optional tip As Integer = 31) As Boolean
+    Private Shared Function PointerNear(bmp As Bitmap, x As Integer) As Boolean
         For px = x - 7 To x + 7
-            For py = tip + 3 To tip + 8
+            For py = 34 To 39
                 If bmp.GetPixel(px, py).GetBrightness() < 0.2 Then Return True
             Next
         Next
@@ -124,6 +122,7 @@ Public Class ColorBarTests
         Dim image As New Bitmap(10, 10)
         Graphics.FromImage(image).Clear(Color.Black)
         bar.BarImage = image
+        ' A bar colour setter makes the next paint take OnPaint's CB branch.
         bar.BarGradientColor1 = Color.Blue
         AssertColor(Color.Black, bar.Painted().GetPixel(60, 15))
         bar.BarImage = Nothing
