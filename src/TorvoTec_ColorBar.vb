@@ -5,6 +5,7 @@ Partial Public Class TorvoTec_ColorBar
 
     Private ptx As Single
     Private VValue As Single
+    Private raisedValue As Single
 
     Private bmp As Bitmap
     Private Pt As Point
@@ -86,8 +87,8 @@ Public Property BarImage() As Bitmap
             ' The pointer reaches 6 pixels left of Pt2.X, so a left edge under 6 would clip it at
             ' the control's edge.
             If Pt.X < 6 Then Pt.X = 6
-            ' A pointer lying right of the new left edge is moved onto that edge.
-            If Pt2.X > Pt.X Then Pt2.X = Pt.X
+            ' A pointer lying left of the new left edge is moved onto that edge.
+            If Pt2.X < Pt.X Then Pt2.X = Pt.X
             Me.Invalidate()
         End Set
     End Property
@@ -433,13 +434,14 @@ Public Property BarImage() As Bitmap
         pts(4).X = Pt2.X - 6
         pts(4).Y = 6 + y
 
-        Dim a As New System.Drawing.Drawing2D.LinearGradientBrush( _
+        Using a As New System.Drawing.Drawing2D.LinearGradientBrush( _
               New System.Drawing.Point(0, y + 0), _
               New System.Drawing.Point(0, y + 10), _
-              color1, color2)
+              color1, color2), p As New Pen(Color.Black, 1I)
 
-        g.FillPolygon(a, pts)
-        g.DrawPolygon(New Pen(Color.Black, 1I), pts)
+            g.FillPolygon(a, pts)
+            g.DrawPolygon(p, pts)
+        End Using
     End Sub
 
     Public Sub drawBMP(ByVal g As Graphics)
@@ -448,12 +450,13 @@ Public Property BarImage() As Bitmap
 
     Public Sub drawRect(ByVal g As Graphics)
         ' Angle 0 runs the gradient left to right, from BarGradientColor1 to BarGradientColor2.
-        Dim gbmp As New System.Drawing.Drawing2D.LinearGradientBrush( _
+        Using gbmp As New System.Drawing.Drawing2D.LinearGradientBrush( _
          New Rectangle(Pt, sz), _
-         BMPColor1, BMPColor2, 0.0F)
+         BMPColor1, BMPColor2, 0.0F), p As New Pen(BMPboarderColor, BMPBoarderWidth)
 
-        g.FillRectangle(gbmp, New Rectangle(Pt, sz))
-        g.DrawRectangle(New Pen(BMPboarderColor, BMPBoarderWidth), New Rectangle(Pt, sz))
+            g.FillRectangle(gbmp, New Rectangle(Pt, sz))
+            g.DrawRectangle(p, New Rectangle(Pt, sz))
+        End Using
     End Sub
 
     Public Sub RefreshValue()
@@ -515,8 +518,9 @@ Public Property BarImage() As Bitmap
         End If
 
         ' This runs on every paint that takes the non-CB branch, including hover and resize
-        ' repaints, so handlers can see the same value more than once.
-        RaiseEvent ValueChanged(Me, EventArgs.Empty)
+        ' repaints, so the event is raised only when the value differs from the last one raised.
+        If _value <> raisedValue Then RaiseEvent ValueChanged(Me, EventArgs.Empty)
+        raisedValue = _value
 
         T = False
     End Sub

@@ -69,6 +69,8 @@ Public Class ColorBarTests
         Dim bmp = bar.Painted()
         Assert.True(PointerNear(bmp, 156))
         Assert.False(PointerNear(bmp, 106))
+        bar.Hover(True)
+        bar.Painted()
         Assert.Equal({25}, seen)
     End Sub
 
