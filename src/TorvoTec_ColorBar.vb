@@ -3,13 +3,13 @@ Imports System.ComponentModel
 Partial Public Class TorvoTec_ColorBar
     Inherits System.Windows.Forms.UserControl
 
-    Private ptx As Single
-    Private VValue As Single
+    Private pointerX As Single
+    Private pointerValue As Single
     Private raisedValue As Single
 
     Private bmp As Bitmap
     Private Pt As Point
-    Private Pt2 As Point
+    Private pointerLocation As Point
     Private sz As Size
     Private pts(4) As Point
 
@@ -19,25 +19,25 @@ Partial Public Class TorvoTec_ColorBar
     Private _MinV As Integer
     Private _MaxV As Integer
 
-    Private color1 As Color
-    Private color2 As Color
+    Private pointerColor As Color
+    Private pointerGradientColor As Color
 
-    Private c1 As Color
-    Private c2 As Color
+    Private _trackColor As Color
+    Private _gradientTrackColor As Color
 
-    Private c3 As Color
-    Private c4 As Color
-    Private c5 As Color
-    Private c6 As Color
+    Private _mouseMoveTrackColor As Color
+    Private _mouseMoveGradientTrackColor As Color
+    Private _mouseDownTrackColor As Color
+    Private _mouseDownGradientTrackColor As Color
 
-    Private BMPboarderColor As Color
-    Private BMPColor1 As Color
-    Private BMPColor2 As Color
+    Private _barBorderColor As Color
+    Private _barGradientColor1 As Color
+    Private _barGradientColor2 As Color
 
-    Private BMPBoarderWidth As Integer
+    Private _barBorderWidth As Integer
 
-    Private T As Boolean
-    Private CB As Boolean
+    Private placeFromValue As Boolean
+    Private barStyleChanged As Boolean
 
     Event ValueChanged(sender As Object, e As EventArgs)
 
@@ -48,7 +48,7 @@ Partial Public Class TorvoTec_ColorBar
 
     End Enum
 
-    Private SZMD As MyReturnedValues
+    Private _sizeMode As MyReturnedValues
 
     Private gpSlider As System.Drawing.Drawing2D.GraphicsPath
 
@@ -84,11 +84,11 @@ Public Property BarImage() As Bitmap
         End Get
         Set(ByVal value As Point)
             Pt = value
-            ' The pointer reaches 6 pixels left of Pt2.X, so a left edge under 6 would clip it at
-            ' the control's edge.
+            ' The pointer reaches 6 pixels left of pointerLocation.X, so a left edge under 6 would
+            ' clip it at the control's edge.
             If Pt.X < 6 Then Pt.X = 6
             ' A pointer lying left of the new left edge is moved onto that edge.
-            If Pt2.X < Pt.X Then Pt2.X = Pt.X
+            If pointerLocation.X < Pt.X Then pointerLocation.X = Pt.X
             Me.Invalidate()
         End Set
     End Property
@@ -105,11 +105,11 @@ Public Property BarImage() As Bitmap
     <Description("Gets or sets the TrackBar Boarder Width."), Category("TrackBar Boarder Width")> _
         Public Property TrackBarBoarderWidth() As Integer
         Get
-            Return BMPBoarderWidth
+            Return _barBorderWidth
         End Get
         Set(ByVal value As Integer)
-            BMPBoarderWidth = value
-            CB = True
+            _barBorderWidth = value
+            barStyleChanged = True
             Me.Invalidate()
         End Set
     End Property
@@ -154,11 +154,11 @@ Public Property BarImage() As Bitmap
             End If
 
 
-            VValue = _value
-            ' T makes the next paint place the pointer from this value instead of reading the
-            ' value from the pointer.
-            T = True
-            ptx = Pt2.X
+            pointerValue = _value
+            ' placeFromValue makes the next paint place the pointer from this value instead of
+            ' reading the value from the pointer.
+            placeFromValue = True
+            pointerX = pointerLocation.X
             Me.Invalidate()
             Me.Invalidate()
             Me.Invalidate()
@@ -167,102 +167,102 @@ Public Property BarImage() As Bitmap
     <Description("Gets or sets the color of the TrackVector."), Category("TrackColor")> _
     Public Property TrackColor() As Color
         Get
-            Return c1
+            Return _trackColor
         End Get
         Set(ByVal value As Color)
-            c1 = value
+            _trackColor = value
             Me.Invalidate()
         End Set
     End Property
     <Description("Gets or sets the Gradient TrackColor of the TrackVector."), Category("Gradient TrackColor")> _
     Public Property GradientTrackColor() As Color
         Get
-            Return c2
+            Return _gradientTrackColor
         End Get
         Set(ByVal value As Color)
-            c2 = value
+            _gradientTrackColor = value
             Me.Invalidate()
         End Set
     End Property
     <Description("Gets or sets the Bar Boarder Color of the TrackBar."), Category("Bar Boarder Color")> _
     Public Property BarBoarderColor() As Color
         Get
-            Return BMPboarderColor
+            Return _barBorderColor
         End Get
         Set(ByVal value As Color)
-            BMPboarderColor = value
-            CB = True
+            _barBorderColor = value
+            barStyleChanged = True
             Me.Invalidate()
         End Set
     End Property
     <Description("Gets or sets the Bar Gradient Color 1 of the TrackBar."), Category("Bar Gradient Color 1")> _
         Public Property BarGradientColor1() As Color
         Get
-            Return BMPColor1
+            Return _barGradientColor1
         End Get
         Set(ByVal value As Color)
-            BMPColor1 = value
-            CB = True
+            _barGradientColor1 = value
+            barStyleChanged = True
             Me.Invalidate()
         End Set
     End Property
     <Description("Gets or sets the Bar Gradient Color 2 of the TrackBar."), Category("Bar Gradient Color 2")> _
         Public Property BarGradientColor2() As Color
         Get
-            Return BMPColor2
+            Return _barGradientColor2
         End Get
         Set(ByVal value As Color)
-            BMPColor2 = value
-            CB = True
+            _barGradientColor2 = value
+            barStyleChanged = True
             Me.Invalidate()
         End Set
     End Property
     <Description("Gets or sets the MouseMove TrackColor of the TrackVector."), Category("MouseMove TrackColor")> _
     Public Property MouseMoveTrackColor() As Color
         Get
-            Return c3
+            Return _mouseMoveTrackColor
         End Get
         Set(ByVal value As Color)
-            c3 = value
+            _mouseMoveTrackColor = value
             Me.Invalidate()
         End Set
     End Property
     <Description("Gets or sets the MouseMoveGradientTrackColor of the TrackVector."), Category("MouseMoveGradientTrackColor")> _
         Public Property MouseMoveGradientTrackColor() As Color
         Get
-            Return c4
+            Return _mouseMoveGradientTrackColor
         End Get
         Set(ByVal value As Color)
-            c4 = value
+            _mouseMoveGradientTrackColor = value
             Me.Invalidate()
         End Set
     End Property
     <Description("Gets or sets the MouseDownTrackColor of the TrackVector."), Category("MouseDownTrackColor")> _
     Public Property MouseDownTrackColor() As Color
         Get
-            Return c5
+            Return _mouseDownTrackColor
         End Get
         Set(ByVal value As Color)
-            c5 = value
+            _mouseDownTrackColor = value
             Me.Invalidate()
         End Set
     End Property
     <Description("Gets or sets the MouseDownGradientTrackColor of the TrackVector."), Category("MouseDownGradientTrackColor")> _
         Public Property MouseDownGradientTrackColor() As Color
         Get
-            Return c6
+            Return _mouseDownGradientTrackColor
         End Get
         Set(ByVal value As Color)
-            c6 = value
+            _mouseDownGradientTrackColor = value
             Me.Invalidate()
         End Set
     End Property
     Public Property SizeMode() As MyReturnedValues
         Get
-            Return SZMD
+            Return _sizeMode
         End Get
         Set(value As MyReturnedValues)
-            SZMD = value
+            _sizeMode = value
             Me.Invalidate()
         End Set
     End Property
@@ -277,24 +277,25 @@ Public Property BarImage() As Bitmap
                 ' the pointer is clamped to that edge, and a press exactly on an edge leaves it
                 ' where it was.
                 If e.X > Pt.X And e.X < sz.Width + Pt.X Then
-                    Pt2 = e.Location
+                    pointerLocation = e.Location
                     Me.Invalidate()
                 End If
                 If e.X > sz.Width + Pt.X Then
-                    Pt2.X = sz.Width + Pt.X
+                    pointerLocation.X = sz.Width + Pt.X
                     Me.Invalidate()
                 End If
                 If e.X < Pt.X Then
-                    Pt2.X = Pt.X
+                    pointerLocation.X = Pt.X
                     Me.Invalidate()
                 End If
             End If
 
-            ' Storing ptx lets the next paint, with T False, derive the value from this position.
-            ptx = Pt2.X
+            ' Storing pointerX lets the next paint, with placeFromValue False, derive the value from
+            ' this position.
+            pointerX = pointerLocation.X
 
-            color1 = c5
-            color2 = c6
+            pointerColor = _mouseDownTrackColor
+            pointerGradientColor = _mouseDownGradientTrackColor
 
 
             Me.Invalidate()
@@ -303,16 +304,16 @@ Public Property BarImage() As Bitmap
 
 
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
-        ' A failing statement, such as converting a non-finite position into Pt2.X, is skipped and
-        ' painting goes on with the next one.
+        ' A failing statement, such as converting a non-finite position into pointerLocation.X, is
+        ' skipped and painting goes on with the next one.
         On Error Resume Next
         MyBase.OnPaint(e)
 
 
-        ' CB is set by the bar border and gradient setters. That paint places the pointer from
-        ' VValue without calling SizeModer or RefreshValue and raises no ValueChanged, then clears
-        ' CB.
-        If CB Then
+        ' barStyleChanged is set by the bar border and gradient setters. That paint places the
+        ' pointer from pointerValue without calling SizeModer or RefreshValue and raises no
+        ' ValueChanged, then clears barStyleChanged.
+        If barStyleChanged Then
 
 
             Dim total = -_MinV + _MaxV
@@ -329,9 +330,9 @@ Public Property BarImage() As Bitmap
             d = sz.Width / total
             quint = myZero * d
 
-            ptx = VValue * d + quint + Pt.X
+            pointerX = pointerValue * d + quint + Pt.X
 
-            Pt2.X = ptx
+            pointerLocation.X = pointerX
 
 
 
@@ -354,7 +355,7 @@ Public Property BarImage() As Bitmap
             End If
             draw(g)
 
-            CB = False
+            barStyleChanged = False
 
         Else
             SizeModer()
@@ -378,10 +379,10 @@ Public Property BarImage() As Bitmap
     Public Sub SizeModer()
         ' Normal keeps ImageSize and ImageLocation as set, Stretch fits the bar to the control,
         ' and AutoSiza fits the control to the image.
-        If SZMD = MyReturnedValues.Stretch Then
-            ' The 14 and 9 margins keep the pointer inside the control: it spans 6 pixels each
-            ' side of Pt2.X and 8 pixels below y. A 200 x 40 control gives a 186 x 31 bar at (6,
-            ' 0), with the pointer in rows 31 to 39.
+        If _sizeMode = MyReturnedValues.Stretch Then
+            ' The 14 and 9 margins keep the pointer inside the control: it spans 6 pixels each side
+            ' of pointerLocation.X and 8 pixels below y. A 200 x 40 control gives a 186 x 31 bar at
+            ' (6, 0), with the pointer in rows 31 to 39.
             sz.Width = Width - 14
             sz.Height = Height - 9
             Pt.X = 6
@@ -390,10 +391,10 @@ Public Property BarImage() As Bitmap
             y = sz.Height
 
 
-        ElseIf SZMD = MyReturnedValues.Normal Then
+        ElseIf _sizeMode = MyReturnedValues.Normal Then
 
 
-        ElseIf SZMD = MyReturnedValues.AutoSiza Then
+        ElseIf _sizeMode = MyReturnedValues.AutoSiza Then
             If Not IsNothing(bmp) Then
                 sz.Width = bmp.Width
                 sz.Height = bmp.Height
@@ -417,27 +418,27 @@ Public Property BarImage() As Bitmap
     End Sub
 
     Public Sub draw(ByVal g As Graphics)
-        ' pts must hold at least five points. The tip sits at (Pt2.X, y), widens to 12 pixels at y
-        ' + 6 and ends in an 8-pixel base at y + 8.
-        pts(0).X = Pt2.X
+        ' pts must hold at least five points. The tip sits at (pointerLocation.X, y), widens to 12
+        ' pixels at y + 6 and ends in an 8-pixel base at y + 8.
+        pts(0).X = pointerLocation.X
         pts(0).Y = 0 + y
 
-        pts(1).X = Pt2.X + 6
+        pts(1).X = pointerLocation.X + 6
         pts(1).Y = 6 + y
 
-        pts(2).X = Pt2.X + 4
+        pts(2).X = pointerLocation.X + 4
         pts(2).Y = 8 + y
 
-        pts(3).X = Pt2.X - 4
+        pts(3).X = pointerLocation.X - 4
         pts(3).Y = 8 + y
 
-        pts(4).X = Pt2.X - 6
+        pts(4).X = pointerLocation.X - 6
         pts(4).Y = 6 + y
 
         Using a As New System.Drawing.Drawing2D.LinearGradientBrush( _
               New System.Drawing.Point(0, y + 0), _
               New System.Drawing.Point(0, y + 10), _
-              color1, color2), p As New Pen(Color.Black, 1I)
+              pointerColor, pointerGradientColor), p As New Pen(Color.Black, 1I)
 
             g.FillPolygon(a, pts)
             g.DrawPolygon(p, pts)
@@ -452,7 +453,7 @@ Public Property BarImage() As Bitmap
         ' Angle 0 runs the gradient left to right, from BarGradientColor1 to BarGradientColor2.
         Using gbmp As New System.Drawing.Drawing2D.LinearGradientBrush( _
          New Rectangle(Pt, sz), _
-         BMPColor1, BMPColor2, 0.0F), p As New Pen(BMPboarderColor, BMPBoarderWidth)
+         _barGradientColor1, _barGradientColor2, 0.0F), p As New Pen(_barBorderColor, _barBorderWidth)
 
             g.FillRectangle(gbmp, New Rectangle(Pt, sz))
             g.DrawRectangle(p, New Rectangle(Pt, sz))
@@ -476,10 +477,10 @@ Public Property BarImage() As Bitmap
         Dim T3 As Single
         Dim T4 As Single
 
-        ' T selects the direction of the mapping. False means the pointer moved, so the value is
-        ' read from ptx; True means the value was set, so the pointer is placed from VValue. T is
-        ' cleared at the end either way.
-        If T = False Then
+        ' placeFromValue selects the direction of the mapping. False means the pointer moved, so the
+        ' value is read from pointerX; True means the value was set, so the pointer is placed from
+        ' pointerValue. placeFromValue is cleared at the end either way.
+        If placeFromValue = False Then
 
 
             total = -_MinV + _MaxV
@@ -493,13 +494,13 @@ Public Property BarImage() As Bitmap
 
 
             ' Inverse of the pointer mapping. With Minimum -50, Maximum 50, bar width 200 and Pt.X
-            ' 6, ptx 107 gives (101 * 0.5) - 50 = 0.5, so VValue can be fractional.
-            VValue = (ptx - Pt.X) * d - myZero
-            _value = VValue
+            ' 6, pointerX 107 gives (101 * 0.5) - 50 = 0.5, so pointerValue can be fractional.
+            pointerValue = (pointerX - Pt.X) * d - myZero
+            _value = pointerValue
 
 
         End If
-        If T = True Then
+        If placeFromValue = True Then
 
 
             T1 = -_MinV + _MaxV
@@ -513,21 +514,21 @@ Public Property BarImage() As Bitmap
 
             ' Same mapping as in OnPaint. Value 0 in the range above gives 0 * 2 + 100 + 6 = 106,
             ' the middle of the bar.
-            ptx = VValue * T3 + T4 + Pt.X
-            Pt2.X = ptx
+            pointerX = pointerValue * T3 + T4 + Pt.X
+            pointerLocation.X = pointerX
         End If
 
-        ' This runs on every paint that takes the non-CB branch, including hover and resize
+        ' This runs on every paint outside the barStyleChanged branch, including hover and resize
         ' repaints, so the event is raised only when the value differs from the last one raised.
         If _value <> raisedValue Then RaiseEvent ValueChanged(Me, EventArgs.Empty)
         raisedValue = _value
 
-        T = False
+        placeFromValue = False
     End Sub
 
     Private Sub ColorBar_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.MouseLeave
-        color1 = c1
-        color2 = c2
+        pointerColor = _trackColor
+        pointerGradientColor = _gradientTrackColor
         Me.Invalidate()
     End Sub
 
@@ -537,23 +538,23 @@ Public Property BarImage() As Bitmap
             If Not Pt = e.Location Then
 
                 If e.X > Pt.X And e.X < sz.Width + Pt.X Then
-                    Pt2 = e.Location
+                    pointerLocation = e.Location
                     Me.Invalidate()
                 End If
                 If e.X > sz.Width + Pt.X Then
-                    Pt2.X = sz.Width + Pt.X
+                    pointerLocation.X = sz.Width + Pt.X
                     Me.Invalidate()
                 End If
                 If e.X < Pt.X Then
-                    Pt2.X = Pt.X
+                    pointerLocation.X = Pt.X
                     Me.Invalidate()
                 End If
             End If
 
-            ptx = Pt2.X
+            pointerX = pointerLocation.X
 
-            color1 = c5
-            color2 = c6
+            pointerColor = _mouseDownTrackColor
+            pointerGradientColor = _mouseDownGradientTrackColor
 
 
             Me.Invalidate()
@@ -561,16 +562,16 @@ Public Property BarImage() As Bitmap
     End Sub
 
     Private Sub ColorBar_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.SizeChanged
-        ' T keeps the value fixed across a resize, so the pointer moves to match the new bar
-        ' width.
-        T = True
+        ' placeFromValue keeps the value fixed across a resize, so the pointer moves to match the
+        ' new bar width.
+        placeFromValue = True
         SizeModer()
         Me.Invalidate()
     End Sub
 
     Private Sub ColorBar_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.MouseEnter
-        color1 = c3
-        color2 = c4
+        pointerColor = _mouseMoveTrackColor
+        pointerGradientColor = _mouseMoveGradientTrackColor
         Me.Invalidate()
     End Sub
     Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick

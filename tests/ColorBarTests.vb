@@ -124,7 +124,7 @@ Public Class ColorBarTests
         Dim image As New Bitmap(10, 10)
         Graphics.FromImage(image).Clear(Color.Black)
         bar.BarImage = image
-        ' A bar colour setter makes the next paint take OnPaint's CB branch.
+        ' A bar colour setter makes the next paint take OnPaint's barStyleChanged branch.
         bar.BarGradientColor1 = Color.Blue
         AssertColor(Color.Black, bar.Painted().GetPixel(60, 15))
         bar.BarImage = Nothing
