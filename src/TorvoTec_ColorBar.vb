@@ -318,8 +318,8 @@ Public Property BarImage() As Bitmap
 
             Dim total = -_MinV + _MaxV
 
-            Dim d As Single
-            Dim quint As Single
+            Dim pixelsPerUnit As Single
+            Dim zeroOffset As Single
 
 
             Dim myZero = -_MinV
@@ -327,10 +327,10 @@ Public Property BarImage() As Bitmap
 
             ' When Minimum equals Maximum, total is zero and these divisions yield a non-finite
             ' position.
-            d = sz.Width / total
-            quint = myZero * d
+            pixelsPerUnit = sz.Width / total
+            zeroOffset = myZero * pixelsPerUnit
 
-            pointerX = pointerValue * d + quint + Pt.X
+            pointerX = pointerValue * pixelsPerUnit + zeroOffset + Pt.X
 
             pointerLocation.X = pointerX
 
@@ -464,18 +464,15 @@ Public Property BarImage() As Bitmap
 
 
         Dim total As Single
-        Dim quint As Single
+        Dim pixelsPerUnit As Single
 
 
         Dim myZero As Single
 
-        Dim d As Single
+        Dim unitsPerPixel As Single
 
 
-        Dim T1 As Single
-        Dim T2 As Single
-        Dim T3 As Single
-        Dim T4 As Single
+        Dim zeroOffset As Single
 
         ' placeFromValue selects the direction of the mapping. False means the pointer moved, so the
         ' value is read from pointerX; True means the value was set, so the pointer is placed from
@@ -489,13 +486,12 @@ Public Property BarImage() As Bitmap
             myZero = -_MinV
 
 
-            d = total / sz.Width
-            quint = sz.Width / total
+            unitsPerPixel = total / sz.Width
 
 
             ' Inverse of the pointer mapping. With Minimum -50, Maximum 50, bar width 200 and Pt.X
             ' 6, pointerX 107 gives (101 * 0.5) - 50 = 0.5, so pointerValue can be fractional.
-            pointerValue = (pointerX - Pt.X) * d - myZero
+            pointerValue = (pointerX - Pt.X) * unitsPerPixel - myZero
             _value = pointerValue
 
 
@@ -503,18 +499,18 @@ Public Property BarImage() As Bitmap
         If placeFromValue = True Then
 
 
-            T1 = -_MinV + _MaxV
+            total = -_MinV + _MaxV
 
 
-            T2 = -_MinV
+            myZero = -_MinV
 
 
-            T3 = sz.Width / T1
-            T4 = T2 * T3
+            pixelsPerUnit = sz.Width / total
+            zeroOffset = myZero * pixelsPerUnit
 
             ' Same mapping as in OnPaint. Value 0 in the range above gives 0 * 2 + 100 + 6 = 106,
             ' the middle of the bar.
-            pointerX = pointerValue * T3 + T4 + Pt.X
+            pointerX = pointerValue * pixelsPerUnit + zeroOffset + Pt.X
             pointerLocation.X = pointerX
         End If
 
