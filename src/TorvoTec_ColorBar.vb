@@ -160,8 +160,6 @@ Public Property BarImage() As Bitmap
             placeFromValue = True
             pointerX = pointerLocation.X
             Me.Invalidate()
-            Me.Invalidate()
-            Me.Invalidate()
         End Set
     End Property
     <Description("Gets or sets the color of the TrackVector."), Category("TrackColor")> _
@@ -346,12 +344,8 @@ Public Property BarImage() As Bitmap
             drawRect(g)
             ' The designer's default image is not drawn on this path; only an image assigned
             ' through BarImage is.
-            If bmp Is PictureBox1.Image Then
-            Else
-
-                If Not bmp Is PictureBox1.Image Then
-                    drawBMP(g)
-                End If
+            If Not bmp Is PictureBox1.Image Then
+                drawBMP(g)
             End If
             draw(g)
 
@@ -421,7 +415,7 @@ Public Property BarImage() As Bitmap
         ' pts must hold at least five points. The tip sits at (pointerLocation.X, y), widens to 12
         ' pixels at y + 6 and ends in an 8-pixel base at y + 8.
         pts(0).X = pointerLocation.X
-        pts(0).Y = 0 + y
+        pts(0).Y = y
 
         pts(1).X = pointerLocation.X + 6
         pts(1).Y = 6 + y
@@ -436,9 +430,9 @@ Public Property BarImage() As Bitmap
         pts(4).Y = 6 + y
 
         Using a As New System.Drawing.Drawing2D.LinearGradientBrush( _
-              New System.Drawing.Point(0, y + 0), _
+              New System.Drawing.Point(0, y), _
               New System.Drawing.Point(0, y + 10), _
-              pointerColor, pointerGradientColor), p As New Pen(Color.Black, 1I)
+              pointerColor, pointerGradientColor), p As New Pen(Color.Black, 1)
 
             g.FillPolygon(a, pts)
             g.DrawPolygon(p, pts)
