@@ -8,12 +8,12 @@ Partial Public Class TorvoTec_ColorBar
     Private raisedValue As Single
 
     Private bmp As Bitmap
-    Private Pt As Point
+    Private _imageLocation As Point
     Private pointerLocation As Point
-    Private sz As Size
+    Private _imageSize As Size
     Private pts(4) As Point
 
-    Private y As Integer
+    Private _trackY As Integer
 
     Private _value As Single
     Private _MinV As Integer
@@ -70,35 +70,35 @@ Public Property BarImage() As Bitmap
     <Description("Gets or sets the used image as trackbar size."), Category("Image Size")> _
     Public Property ImageSize() As Size
         Get
-            Return sz
+            Return _imageSize
         End Get
         Set(ByVal value As Size)
-            sz = value
+            _imageSize = value
             Me.Invalidate()
         End Set
     End Property
     <Description("Gets or sets the used image as trackbar Location."), Category("Image Location")> _
     Public Property ImageLocation() As Point
         Get
-            Return Pt
+            Return _imageLocation
         End Get
         Set(ByVal value As Point)
-            Pt = value
+            _imageLocation = value
             ' The pointer reaches 6 pixels left of pointerLocation.X, so a left edge under 6 would
             ' clip it at the control's edge.
-            If Pt.X < 6 Then Pt.X = 6
+            If _imageLocation.X < 6 Then _imageLocation.X = 6
             ' A pointer lying left of the new left edge is moved onto that edge.
-            If pointerLocation.X < Pt.X Then pointerLocation.X = Pt.X
+            If pointerLocation.X < _imageLocation.X Then pointerLocation.X = _imageLocation.X
             Me.Invalidate()
         End Set
     End Property
     <Description("Gets or sets the used image as track vector Y axis location."), Category("Track Y")> _
     Public Property Track_Y() As Integer
         Get
-            Return y
+            Return _trackY
         End Get
         Set(ByVal value As Integer)
-            y = value
+            _trackY = value
             Me.Invalidate()
         End Set
     End Property
@@ -270,20 +270,20 @@ Public Property BarImage() As Bitmap
     Private Sub ColorBar_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
         If e.Button = Windows.Forms.MouseButtons.Left Then
             ' A press at the bar's top-left corner itself is ignored.
-            If Not Pt = e.Location Then
+            If Not _imageLocation = e.Location Then
                 ' Only a press strictly inside the bar moves the pointer to it. Beyond either edge
                 ' the pointer is clamped to that edge, and a press exactly on an edge leaves it
                 ' where it was.
-                If e.X > Pt.X And e.X < sz.Width + Pt.X Then
+                If e.X > _imageLocation.X And e.X < _imageSize.Width + _imageLocation.X Then
                     pointerLocation = e.Location
                     Me.Invalidate()
                 End If
-                If e.X > sz.Width + Pt.X Then
-                    pointerLocation.X = sz.Width + Pt.X
+                If e.X > _imageSize.Width + _imageLocation.X Then
+                    pointerLocation.X = _imageSize.Width + _imageLocation.X
                     Me.Invalidate()
                 End If
-                If e.X < Pt.X Then
-                    pointerLocation.X = Pt.X
+                If e.X < _imageLocation.X Then
+                    pointerLocation.X = _imageLocation.X
                     Me.Invalidate()
                 End If
             End If
@@ -325,10 +325,10 @@ Public Property BarImage() As Bitmap
 
             ' When Minimum equals Maximum, total is zero and these divisions yield a non-finite
             ' position.
-            pixelsPerUnit = sz.Width / total
+            pixelsPerUnit = _imageSize.Width / total
             zeroOffset = myZero * pixelsPerUnit
 
-            pointerX = pointerValue * pixelsPerUnit + zeroOffset + Pt.X
+            pointerX = pointerValue * pixelsPerUnit + zeroOffset + _imageLocation.X
 
             pointerLocation.X = pointerX
 
@@ -375,14 +375,14 @@ Public Property BarImage() As Bitmap
         ' and AutoSiza fits the control to the image.
         If _sizeMode = MyReturnedValues.Stretch Then
             ' The 14 and 9 margins keep the pointer inside the control: it spans 6 pixels each side
-            ' of pointerLocation.X and 8 pixels below y. A 200 x 40 control gives a 186 x 31 bar at
-            ' (6, 0), with the pointer in rows 31 to 39.
-            sz.Width = Width - 14
-            sz.Height = Height - 9
-            Pt.X = 6
-            Pt.Y = 0
+            ' of pointerLocation.X and 8 pixels below _trackY. A 200 x 40 control gives a 186 x 31
+            ' bar at (6, 0), with the pointer in rows 31 to 39.
+            _imageSize.Width = Width - 14
+            _imageSize.Height = Height - 9
+            _imageLocation.X = 6
+            _imageLocation.Y = 0
 
-            y = sz.Height
+            _trackY = _imageSize.Height
 
 
         ElseIf _sizeMode = MyReturnedValues.Normal Then
@@ -390,16 +390,16 @@ Public Property BarImage() As Bitmap
 
         ElseIf _sizeMode = MyReturnedValues.AutoSiza Then
             If Not IsNothing(bmp) Then
-                sz.Width = bmp.Width
-                sz.Height = bmp.Height
-                Pt.X = 6
-                Pt.Y = 0
+                _imageSize.Width = bmp.Width
+                _imageSize.Height = bmp.Height
+                _imageLocation.X = 6
+                _imageLocation.Y = 0
                 ' Assigning Width and Height raises SizeChanged, which runs SizeModer again. The
                 ' second pass computes the same sizes, so it stops there.
-                Width = sz.Width + 14
-                Height = sz.Height + 9
+                Width = _imageSize.Width + 14
+                Height = _imageSize.Height + 9
 
-                y = sz.Height
+                _trackY = _imageSize.Height
 
 
             Else
@@ -412,45 +412,45 @@ Public Property BarImage() As Bitmap
     End Sub
 
     Public Sub draw(ByVal g As Graphics)
-        ' pts must hold at least five points. The tip sits at (pointerLocation.X, y), widens to 12
-        ' pixels at y + 6 and ends in an 8-pixel base at y + 8.
+        ' pts must hold at least five points. The tip sits at (pointerLocation.X, _trackY), widens
+        ' to 12 pixels at _trackY + 6 and ends in an 8-pixel base at _trackY + 8.
         pts(0).X = pointerLocation.X
-        pts(0).Y = y
+        pts(0).Y = _trackY
 
         pts(1).X = pointerLocation.X + 6
-        pts(1).Y = 6 + y
+        pts(1).Y = 6 + _trackY
 
         pts(2).X = pointerLocation.X + 4
-        pts(2).Y = 8 + y
+        pts(2).Y = 8 + _trackY
 
         pts(3).X = pointerLocation.X - 4
-        pts(3).Y = 8 + y
+        pts(3).Y = 8 + _trackY
 
         pts(4).X = pointerLocation.X - 6
-        pts(4).Y = 6 + y
+        pts(4).Y = 6 + _trackY
 
-        Using a As New System.Drawing.Drawing2D.LinearGradientBrush( _
-              New System.Drawing.Point(0, y), _
-              New System.Drawing.Point(0, y + 10), _
+        Using brush As New System.Drawing.Drawing2D.LinearGradientBrush( _
+              New System.Drawing.Point(0, _trackY), _
+              New System.Drawing.Point(0, _trackY + 10), _
               pointerColor, pointerGradientColor), p As New Pen(Color.Black, 1)
 
-            g.FillPolygon(a, pts)
+            g.FillPolygon(brush, pts)
             g.DrawPolygon(p, pts)
         End Using
     End Sub
 
     Public Sub drawBMP(ByVal g As Graphics)
-        g.DrawImage(bmp, New Rectangle(Pt, sz))
+        g.DrawImage(bmp, New Rectangle(_imageLocation, _imageSize))
     End Sub
 
     Public Sub drawRect(ByVal g As Graphics)
         ' Angle 0 runs the gradient left to right, from BarGradientColor1 to BarGradientColor2.
-        Using gbmp As New System.Drawing.Drawing2D.LinearGradientBrush( _
-         New Rectangle(Pt, sz), _
+        Using brush As New System.Drawing.Drawing2D.LinearGradientBrush( _
+         New Rectangle(_imageLocation, _imageSize), _
          _barGradientColor1, _barGradientColor2, 0.0F), p As New Pen(_barBorderColor, _barBorderWidth)
 
-            g.FillRectangle(gbmp, New Rectangle(Pt, sz))
-            g.DrawRectangle(p, New Rectangle(Pt, sz))
+            g.FillRectangle(brush, New Rectangle(_imageLocation, _imageSize))
+            g.DrawRectangle(p, New Rectangle(_imageLocation, _imageSize))
         End Using
     End Sub
 
@@ -480,12 +480,13 @@ Public Property BarImage() As Bitmap
             myZero = -_MinV
 
 
-            unitsPerPixel = total / sz.Width
+            unitsPerPixel = total / _imageSize.Width
 
 
-            ' Inverse of the pointer mapping. With Minimum -50, Maximum 50, bar width 200 and Pt.X
-            ' 6, pointerX 107 gives (101 * 0.5) - 50 = 0.5, so pointerValue can be fractional.
-            pointerValue = (pointerX - Pt.X) * unitsPerPixel - myZero
+            ' Inverse of the pointer mapping. With Minimum -50, Maximum 50, bar width 200 and
+            ' _imageLocation.X 6, pointerX 107 gives (101 * 0.5) - 50 = 0.5, so pointerValue can be
+            ' fractional.
+            pointerValue = (pointerX - _imageLocation.X) * unitsPerPixel - myZero
             _value = pointerValue
 
 
@@ -499,12 +500,12 @@ Public Property BarImage() As Bitmap
             myZero = -_MinV
 
 
-            pixelsPerUnit = sz.Width / total
+            pixelsPerUnit = _imageSize.Width / total
             zeroOffset = myZero * pixelsPerUnit
 
             ' Same mapping as in OnPaint. Value 0 in the range above gives 0 * 2 + 100 + 6 = 106,
             ' the middle of the bar.
-            pointerX = pointerValue * pixelsPerUnit + zeroOffset + Pt.X
+            pointerX = pointerValue * pixelsPerUnit + zeroOffset + _imageLocation.X
             pointerLocation.X = pointerX
         End If
 
@@ -525,18 +526,18 @@ Public Property BarImage() As Bitmap
     Private Sub ColorBar_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
 
         If e.Button = Windows.Forms.MouseButtons.Left Then
-            If Not Pt = e.Location Then
+            If Not _imageLocation = e.Location Then
 
-                If e.X > Pt.X And e.X < sz.Width + Pt.X Then
+                If e.X > _imageLocation.X And e.X < _imageSize.Width + _imageLocation.X Then
                     pointerLocation = e.Location
                     Me.Invalidate()
                 End If
-                If e.X > sz.Width + Pt.X Then
-                    pointerLocation.X = sz.Width + Pt.X
+                If e.X > _imageSize.Width + _imageLocation.X Then
+                    pointerLocation.X = _imageSize.Width + _imageLocation.X
                     Me.Invalidate()
                 End If
-                If e.X < Pt.X Then
-                    pointerLocation.X = Pt.X
+                If e.X < _imageLocation.X Then
+                    pointerLocation.X = _imageLocation.X
                     Me.Invalidate()
                 End If
             End If
